@@ -226,7 +226,7 @@ Public Class MelroFen
         End Get
         Set(ByVal value As Boolean)
 
-            pShowTreeIconsLarge = False
+            pShowTreeIconsLarge = value
 
         End Set
     End Property
