@@ -88,6 +88,7 @@ Public Class MelroFen
         'init image imagelists
         If ImgListSmall IsNot Nothing Then
             IMGLST_Small = ImgListSmall
+            TREE_Main.ImageList = IMGLST_Small
         Else
             'add empty img
             IMGLST_Small.Images.Add(New Drawing.Bitmap(IMGLST_Small.ImageSize.Width, IMGLST_Small.ImageSize.Height))
