@@ -124,6 +124,7 @@ Public Class MelroFen
 
         'init editMode
         Me.EditMode = False
+        CHK_EditMode_CheckedChanged(Me, EventArgs.Empty)
 
     End Sub
 
