@@ -51,14 +51,13 @@ Public Module Host
     End Function
 
     ''' <summary>Moves the cursor to the screen point P and raises DragOver (and DragDrop) there.</summary>
-    Public Function Drag(ByVal uc As TORTERIO.MelroFen, ByVal Data As Object, ByVal P As Point, Optional Drop As Boolean = True) As DragEventArgs
+    Public Sub Drag(ByVal uc As TORTERIO.MelroFen, ByVal Data As Object, ByVal P As Point, Optional Drop As Boolean = True)
         Cursor.Position = P
         Application.DoEvents()
         Dim e As New DragEventArgs(If(TryCast(Data, IDataObject), New DataObject(Data)), 0, P.X, P.Y, DragDropEffects.All, DragDropEffects.Move)
         Raise(uc.TREE_Main, "OnDragOver", e)
         If Drop Then Raise(uc.TREE_Main, "OnDragDrop", e)
-        Return e
-    End Function
+    End Sub
 
     Public Function Texts(ByVal Nodes As TreeNodeCollection) As String
         Return String.Join(",", Nodes.Cast(Of TreeNode).Select(Function(n) n.Text))
