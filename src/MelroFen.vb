@@ -628,6 +628,7 @@ Public Class MelroFen
                     nNewNode = TREE_Main.Nodes.Add(sNodeText, sNodeText)
                     nNewNode.Text = getNodeText(nNewNode, nNewNode.Text, nNewNode.Text, False)
                     TREE_Main.SelectedNode = nNewNode
+                    nOverFileSystem = nNewNode
                 End If
                 'make selected node visible
                 TREE_Main.SelectedNode.EnsureVisible()

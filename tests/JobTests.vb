@@ -115,7 +115,7 @@ Public Class JobTests
         Assert.Equal("Report.final", uc.Nodes(4).Text)
         Assert.Same(uc.Nodes(4), uc.SelectedNode)
         Host.Drag(uc, "text", Host.At(uc, Nothing, 0))
-        Assert.Equal({"Main 3:/tmp/Report.final.txt", "-:/tmp/Report.final.txt", "other"}, got)
+        Assert.Equal({"Main 3:/tmp/Report.final.txt", "Report.final:/tmp/Report.final.txt", "other"}, got)
     End Sub
 
     <Fact>
