@@ -535,7 +535,7 @@ Public Class MelroFen
                 End If
 
                 'Continue move Node
-                If pNodeOver.FullPath.StartsWith(tnDest.FullPath) = True AndAlso pNodeOver.Level <> tnDest.Level Then
+                If (pNodeOver.FullPath & Me.TREE_Main.PathSeparator).StartsWith(tnDest.FullPath & Me.TREE_Main.PathSeparator) = True AndAlso pNodeOver.Level <> tnDest.Level Then
                     'node can not move into higher up path
                     GoTo Btn_e_DragDrop_Node_Fail
                 Else

@@ -100,6 +100,10 @@ Public Class JobTests
         Host.Drag(uc, uc.Nodes(0), Host.At(uc, uc.Nodes(2), 14))
         Assert.Equal("Main 2,Main 3,Main 1,Main 4", Host.Texts(uc.Nodes))
         Assert.Equal("Main 1", uc.SelectedNode.Text)
+        uc.Nodes(0).Text = "Main 10"
+        uc.Nodes(0).Expand()
+        Host.Drag(uc, uc.Nodes(2), Host.At(uc, uc.Nodes(0).Nodes(0), 14))
+        Assert.Equal("Sub 2A,Main 1,Sub 2B,Sub 2C", Host.Texts(uc.Nodes(0).Nodes))
     End Sub
 
     <Fact>
