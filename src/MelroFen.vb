@@ -909,9 +909,9 @@ Btn_e_DragDrop_Node_Fail:
                         nColl = e.Node.Parent.Nodes
                     End If
 
-                    ' ContainsKey compares against the node Name (key), not Text. getNodeText
-                    ' compares Text.
-                    If nColl.ContainsKey(e.Label) = True Then
+                    ' A sibling with the label as its key (Name) or its text cancels the edit;
+                    ' getNodeText compares Text and returns another text when a sibling has it.
+                    If nColl.ContainsKey(e.Label) = True OrElse getNodeText(e.Node, e.Node.Text, e.Label, False) <> e.Label Then
                         e.CancelEdit = True
                         e.Node.Text = getNodeText(e.Node, e.Node.Text, e.Label, True)
                     End If

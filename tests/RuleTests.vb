@@ -17,12 +17,13 @@ Public Class RuleTests
         Dim uc = Host.Show()
         Dim n = uc.Nodes(0)
         uc.Nodes(1).Name = "Main 2"
-        uc.editLabel(n)
-        Dim labels = {"", "a;b", "Main 2"}
+        Dim labels = {"", "a;b", "Main 2", "Main 3"}
         Dim messages = {"The label can not be blank.",
                         "The label contains invalid characters." & vbCrLf & "Disallowed Char's are: '\', ';', '""', '*', '?', '$'",
+                        "An item with that name already exists, item was renamed.",
                         "An item with that name already exists, item was renamed."}
-        For i = 0 To 2
+        For i = 0 To 3
+            If Not n.IsEditing Then uc.editLabel(n)
             Host.Answer("OK")
             uc.TREE_Main.Controls.OfType(Of TextBox).Single().Text = labels(i)
             n.EndEdit(False)
