@@ -1317,25 +1317,30 @@ Btn_e_DragDrop_Node_Fail:
         If Me.TREE_Main.SelectedNode IsNot Nothing Then
             Dim nSelectedNode As TreeNode = Me.TREE_Main.SelectedNode
             Dim nNode As TreeNode = Nothing
-            Using ms As New IO.MemoryStream()
-                Dim bf As New Runtime.Serialization.Formatters.Binary.BinaryFormatter()
-                ' The BinaryFormatter round trip copies the node with its whole subtree.
-                bf.Serialize(ms, nSelectedNode)
-                ms.Position = 0
-                nNode = CType(bf.Deserialize(ms), TreeNode)
+            Try
+                Using ms As New IO.MemoryStream()
+                    Dim bf As New Runtime.Serialization.Formatters.Binary.BinaryFormatter()
+                    ' The BinaryFormatter round trip copies the node with its whole subtree.
+                    bf.Serialize(ms, nSelectedNode)
+                    ms.Position = 0
+                    nNode = CType(bf.Deserialize(ms), TreeNode)
 
-                'copy tagContent manualy
-                If nNode.Tag Is Nothing AndAlso nSelectedNode.Tag IsNot Nothing Then
-                    Using ms2 As New IO.MemoryStream()
-                        Dim bf2 As New Runtime.Serialization.Formatters.Binary.BinaryFormatter()
-                        bf.Serialize(ms2, nSelectedNode.Tag)
-                        ms2.Position = 0
-                        nNode.Tag = bf.Deserialize(ms2)
-                    End Using
-                End If
+                    'copy tagContent manualy
+                    If nNode.Tag Is Nothing AndAlso nSelectedNode.Tag IsNot Nothing Then
+                        Using ms2 As New IO.MemoryStream()
+                            Dim bf2 As New Runtime.Serialization.Formatters.Binary.BinaryFormatter()
+                            bf.Serialize(ms2, nSelectedNode.Tag)
+                            ms2.Position = 0
+                            nNode.Tag = bf.Deserialize(ms2)
+                        End Using
+                    End If
 
 
-            End Using
+                End Using
+            Catch ex As Runtime.Serialization.SerializationException
+                ' A Tag that can not be serialized: Clone copies the subtree and shares the Tag.
+                nNode = CType(nSelectedNode.Clone, TreeNode)
+            End Try
             If nNode IsNot Nothing Then
                 'copy node into parent
                 If nSelectedNode.Parent IsNot Nothing Then

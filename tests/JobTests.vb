@@ -64,6 +64,10 @@ Public Class JobTests
         uc.copyNode(n)
         Assert.Equal("Main 1,Main 2,Main 2 [1],Main 3,Main 4", Host.Texts(uc.Nodes))
         Assert.Equal("data", uc.Nodes(2).Tag)
+        Dim plain = uc.Nodes(0), tag As New Label()
+        plain.Tag = tag
+        uc.copyNode(plain)
+        Assert.Same(tag, uc.Nodes(1).Tag)
     End Sub
 
     <Fact>
