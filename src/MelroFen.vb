@@ -474,6 +474,7 @@ Public Class MelroFen
         Dim g As Drawing.Graphics = Drawing.Graphics.FromImage(tBMap)
         g.InterpolationMode = Drawing.Drawing2D.InterpolationMode.HighQualityBicubic
         g.DrawImage(Img, 0, 0, newSize.Width, newSize.Height)
+        g.Dispose()
 
         Return tBMap
     End Function
@@ -847,6 +848,7 @@ Btn_e_DragDrop_Node_Fail:
                             'test if mouse is within the  node-height
                             If tCursorRelPos.Y >= nRectAng.Top AndAlso tCursorRelPos.Y <= nRectAng.Bottom Then
                                 'show img
+                                If Me.pImgViewForm IsNot Nothing Then Me.pImgViewForm.Dispose()
                                 Me.pImgViewForm = New TORTERIO.F_ImgPopup
                                 Me.pImgViewForm.setImg(Me.IMGLST_Large.Images.Item(tNodeUnderCursor.ImageIndex))
 
@@ -1073,6 +1075,7 @@ Btn_e_DragDrop_Node_Fail:
         'insert befor NodeOver
         If NodeOver IsNot Nothing Then
             Dim g As System.Drawing.Graphics = Me.TREE_Main.CreateGraphics
+            Dim tBrush As New SolidBrush(pDragDestObjectsColor), tPen As New Pen(Me.DragPreviewObjectsColor, 2)
             ' The marker starts left of the icon: the icon width plus 8 px.
             Dim tHLeft As Integer = NodeOver.Bounds.Left - getNodeImageSmallWidth8(NodeOver)
             Dim tHRight As Integer = Me.TREE_Main.Width - 4
@@ -1116,11 +1119,11 @@ Btn_e_DragDrop_Node_Fail:
                     'draw arrows
                     Dim tDestPolyLeft() As Point = {New Point(tHLeft, tPosY - 4), New Point(tHLeft, tPosY + 4), New Point(tHLeft + 4, tPosY), New Point(tHLeft + 4, tPosY - 1), New Point(tHLeft, tPosY - 5)}
                     Dim tDestPolyRight() As Point = {New Point(tHRight, tPosY - 4), New Point(tHRight, tPosY + 4), New Point(tHRight - 4, tPosY), New Point(tHRight - 4, tPosY - 1), New Point(tHRight, tPosY - 5)}
-                    g.FillPolygon(New SolidBrush(pDragDestObjectsColor), tDestPolyLeft)
-                    g.FillPolygon(New SolidBrush(pDragDestObjectsColor), tDestPolyRight)
+                    g.FillPolygon(tBrush, tDestPolyLeft)
+                    g.FillPolygon(tBrush, tDestPolyRight)
 
                     'draw Line
-                    g.DrawLine(New Pen(Me.DragPreviewObjectsColor, 2), New Point(tHLeft, tPosY), New Point(tHRight, tPosY))
+                    g.DrawLine(tPen, New Point(tHLeft, tPosY), New Point(tHRight, tPosY))
 
                     Me.tLastRectAng = tRectAng
                 End If
@@ -1137,13 +1140,16 @@ Btn_e_DragDrop_Node_Fail:
                     Me.TREE_Main.Update()
 
                     Dim tDestPolyLeft() As Point = {New Point(tHLeft, tPosY + 4), New Point(tHLeft, tPosY + 4), New Point(tHRight, tPosY), New Point(tHRight, tPosY - 1), New Point(tHLeft, tPosY - 5)}
-                    g.FillPolygon(New SolidBrush(pDragDestObjectsColor), tDestPolyLeft)
+                    g.FillPolygon(tBrush, tDestPolyLeft)
 
                     Me.tLastRectAng = tRectAng
                 End If
 
                 tResetDestObjects = False
             End If
+            g.Dispose()
+            tBrush.Dispose()
+            tPen.Dispose()
         End If
 
         'clear rect
