@@ -913,9 +913,10 @@ Btn_e_DragDrop_Node_Fail:
 
                     ' A sibling with the label as its key (Name) or its text cancels the edit;
                     ' getNodeText compares Text and returns another text when a sibling has it.
-                    If nColl.ContainsKey(e.Label) = True OrElse getNodeText(e.Node, e.Node.Text, e.Label, False) <> e.Label Then
+                    Dim tNodeText As String = getNodeText(e.Node, e.Node.Text, e.Label, True)
+                    If nColl.ContainsKey(e.Label) = True OrElse tNodeText <> e.Label Then
                         e.CancelEdit = True
-                        e.Node.Text = getNodeText(e.Node, e.Node.Text, e.Label, True)
+                        e.Node.Text = tNodeText
                     End If
 
                     'end edit
