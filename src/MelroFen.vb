@@ -519,15 +519,14 @@ Public Class MelroFen
             'drag node from treeview (move)
             If pNodeOver IsNot Nothing AndAlso e.Data.GetDataPresent("System.Windows.Forms.TreeNode", False) = True Then
                 'get accepted nodeType
-                Dim tnDest As TreeNode
-                ' tnDest holds the dragged node, not the drop target. The target is pNodeOver,
-                ' recorded during DragOver.
-                tnDest = CType(e.Data.GetData("System.Windows.Forms.TreeNode"), TreeNode)
-                If tnDest IsNot Nothing Then
+                Dim tnSource As TreeNode
+                ' The drop target is pNodeOver, recorded during DragOver.
+                tnSource = CType(e.Data.GetData("System.Windows.Forms.TreeNode"), TreeNode)
+                If tnSource IsNot Nothing Then
                     ' The dragged node must come from this tree or from a tree whose Name is
                     ' listed in allowedDropSourceControlNames. Any other source jumps to the fail
                     ' label and leaves the tree unchanged.
-                    If tnDest.TreeView.Name = Me.TREE_Main.Name OrElse Me.allowedDropSourceControlNames.ToUpper.Contains(";" & tnDest.TreeView.Name.ToUpper & ";") = True Then
+                    If tnSource.TreeView.Name = Me.TREE_Main.Name OrElse Me.allowedDropSourceControlNames.ToUpper.Contains(";" & tnSource.TreeView.Name.ToUpper & ";") = True Then
                     Else
                         GoTo Btn_e_DragDrop_Node_Fail
                     End If
@@ -536,7 +535,7 @@ Public Class MelroFen
                 End If
 
                 'Continue move Node
-                If (pNodeOver.FullPath & Me.TREE_Main.PathSeparator).StartsWith(tnDest.FullPath & Me.TREE_Main.PathSeparator) = True AndAlso pNodeOver.Level <> tnDest.Level Then
+                If (pNodeOver.FullPath & Me.TREE_Main.PathSeparator).StartsWith(tnSource.FullPath & Me.TREE_Main.PathSeparator) = True AndAlso pNodeOver.Level <> tnSource.Level Then
                     'node can not move into higher up path
                     GoTo Btn_e_DragDrop_Node_Fail
                 Else
@@ -572,42 +571,42 @@ Public Class MelroFen
                     End If
 
                     'insert clone of node (no reference trap)
-                    Dim tnDestClone As TreeNode = CType(tnDest.Clone, TreeNode)
-                    nDestDropList.Insert(nDestDropIndexPos, tnDestClone)
+                    Dim tnSourceClone As TreeNode = CType(tnSource.Clone, TreeNode)
+                    nDestDropList.Insert(nDestDropIndexPos, tnSourceClone)
 
                     'remove source node within the same treeview
-                    If tnDest.TreeView.Name = Me.TREE_Main.Name Then
+                    If tnSource.TreeView.Name = Me.TREE_Main.Name Then
                         'remove source node
-                        tnDest.Remove()
+                        tnSource.Remove()
                         ' Renamed after the source is gone, so a move within the same parent keeps
                         ' its text instead of getting a counter.
-                        tnDestClone.Text = getNodeText(tnDestClone, tnDestClone.Text, tnDestClone.Text, False)
+                        tnSourceClone.Text = getNodeText(tnSourceClone, tnSourceClone.Text, tnSourceClone.Text, False)
 
                     Else
                         'copy img
-                        tnDestClone.Text = getNodeText(tnDestClone, tnDestClone.Text, tnDestClone.Text, False)
+                        tnSourceClone.Text = getNodeText(tnSourceClone, tnSourceClone.Text, tnSourceClone.Text, False)
 
-                        If tnDest.ImageIndex >= 0 AndAlso tnDest.TreeView.ImageList IsNot Nothing AndAlso tnDestClone.TreeView.ImageList IsNot Nothing Then
+                        If tnSource.ImageIndex >= 0 AndAlso tnSource.TreeView.ImageList IsNot Nothing AndAlso tnSourceClone.TreeView.ImageList IsNot Nothing Then
                             'set image to original node
                             Dim nImgSmall, nImgLarge As Drawing.Image
-                            nImgSmall = tnDest.TreeView.ImageList.Images.Item(tnDest.ImageIndex)
+                            nImgSmall = tnSource.TreeView.ImageList.Images.Item(tnSource.ImageIndex)
                             nImgLarge = Nothing
                             Dim nIDX As Integer
                             ' ImgLarge is passed as Nothing, so addToImgList builds the large
                             ' image by scaling the small one. nIDX indexes this control's lists
                             ' and is 0 if nothing was added.
                             nIDX = addToImgList(nImgSmall, nImgLarge)
-                            tnDest.TreeView.ImageList.Images.Item(tnDest.ImageIndex) = nImgSmall
+                            tnSource.TreeView.ImageList.Images.Item(tnSource.ImageIndex) = nImgSmall
 
-                            tnDestClone.ImageIndex = nIDX
-                            tnDestClone.SelectedImageIndex = nIDX
+                            tnSourceClone.ImageIndex = nIDX
+                            tnSourceClone.SelectedImageIndex = nIDX
                         End If
 
                     End If
 
                     'show node
-                    tnDestClone.EnsureVisible()
-                    Me.TREE_Main.SelectedNode = tnDestClone
+                    tnSourceClone.EnsureVisible()
+                    Me.TREE_Main.SelectedNode = tnSourceClone
                 End If
             ElseIf e.Data.GetDataPresent("FileDrop", False) Then
 
