@@ -682,7 +682,7 @@ Btn_e_DragDrop_Node_Fail:
         If EditMode = True Then
             Dim NodeOver As TreeNode = Me.TREE_Main.GetNodeAt(Me.TREE_Main.PointToClient(Cursor.Position))
 
-            Dim nDrag2 As TreeNode = TryCast(e.Data.GetData("System.Windows.Forms.TreeNode"), TreeNode)
+            Dim nDragNode As TreeNode = TryCast(e.Data.GetData("System.Windows.Forms.TreeNode"), TreeNode)
             Dim nodeOverExpanded As Boolean = False
             Dim CursorRelPosX = getCursorPosX_OnNode6(NodeOver, Me.TREE_Main.PointToClient(Cursor.Position).X)
             Dim CursorRelPosY = getCursorPosY_OnNode6(NodeOver, Me.TREE_Main.PointToClient(Cursor.Position).Y)
@@ -691,7 +691,7 @@ Btn_e_DragDrop_Node_Fail:
             ' pNodeOver keeps the last target.
             If e.Data Is Nothing OrElse CursorRelPosY < 1 Then
                 'ignore: invalid dropzone
-            ElseIf NodeOver IsNot Nothing AndAlso nDrag2 IsNot Nothing AndAlso NodeOver.FullPath = nDrag2.FullPath Then
+            ElseIf NodeOver IsNot Nothing AndAlso nDragNode IsNot Nothing AndAlso NodeOver.FullPath = nDragNode.FullPath Then
                 'ignore: dragging the node over its own item
             Else
                 If NodeOver IsNot Nothing Then
