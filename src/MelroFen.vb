@@ -2,11 +2,11 @@ Public Class MelroFen
 
 #Region "variables"
     ''' <summary>
-    ''' Drop target and zone, recorded during DragOver and read in DragDrop. pDropNodeOver is -1, 0
+    ''' Drop target and zone, recorded during DragOver and read in DragDrop. pNodeOverRelPos is -1, 0
     ''' or 1.
     ''' </summary>
     Private pNodeOver As TreeNode = Nothing
-    Private pDropNodeOver As Integer = 0
+    Private pNodeOverRelPos As Integer = 0
     Private pDragDestObjectsColor As Color = Color.DarkBlue
     Private pTreeNodeName_disallowedChars() As Char
     Private pTreeNodeName_disallowedString As String
@@ -543,16 +543,16 @@ Public Class MelroFen
                     Dim nDestDropIndexPos As Integer = 0
                     Dim nDestDropIndexInsert As Boolean = False
 
-                    ' pDropNodeOver as set by drawDragDestObjects: 0 inserts as first child, -1
+                    ' pNodeOverRelPos as set by drawDragDestObjects: 0 inserts as first child, -1
                     ' inserts before pNodeOver and 1 after it, in the same sibling list.
-                    If pDropNodeOver = 0 Then
+                    If pNodeOverRelPos = 0 Then
                         'insert to nodeOver
                         nDestDropList = pNodeOver.Nodes
                         nDestDropIndexPos = 0
                     ElseIf pNodeOver.Parent Is Nothing Then
                         'insert into root
                         nDestDropList = Me.TREE_Main.Nodes
-                        If pDropNodeOver = -1 Then
+                        If pNodeOverRelPos = -1 Then
                             'insert befor Parent
                             nDestDropIndexPos = pNodeOver.Index
                         Else
@@ -562,7 +562,7 @@ Public Class MelroFen
                     Else
                         'insert into parent
                         nDestDropList = pNodeOver.Parent.Nodes
-                        If pDropNodeOver = -1 Then
+                        If pNodeOverRelPos = -1 Then
                             'insert befor Parent
                             nDestDropIndexPos = pNodeOver.Index
                         Else
@@ -1057,7 +1057,7 @@ Btn_e_DragDrop_Node_Fail:
     ''' <summary>
     ''' Markers are painted with CreateGraphics outside the paint cycle, so any repaint erases them.
     ''' tLastRectAng keeps the painted strip so it can be invalidated before the next marker or on
-    ''' reset. This call also records the target in pNodeOver and pDropNodeOver, which DragDrop
+    ''' reset. This call also records the target in pNodeOver and pNodeOverRelPos, which DragDrop
     ''' reads.
     ''' </summary>
     Private Sub drawDragDestObjects(ByVal NodeOver As TreeNode, ByVal relPos As Integer)
@@ -1070,7 +1070,7 @@ Btn_e_DragDrop_Node_Fail:
 
         'for toolTipLust del
         pNodeOver = NodeOver
-        pDropNodeOver = relPos
+        pNodeOverRelPos = relPos
 
         'insert befor NodeOver
         If NodeOver IsNot Nothing Then
