@@ -888,7 +888,7 @@ Btn_e_DragDrop_Node_Fail:
     End Sub
 
     Private pNodeUnderCursor As TreeNode = Nothing
-    Private tLastRectAng As Rectangle = New Rectangle(0, 0, 0, 0)
+    Private pLastRectAng As Rectangle = New Rectangle(0, 0, 0, 0)
 
     Private Sub TREE_Main_AfterSelect(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs) Handles TREE_Main.AfterSelect
         If EditMode = True Then
@@ -1056,7 +1056,7 @@ Btn_e_DragDrop_Node_Fail:
 
     ''' <summary>
     ''' Markers are painted with CreateGraphics outside the paint cycle, so any repaint erases them.
-    ''' tLastRectAng keeps the painted strip so it can be invalidated before the next marker or on
+    ''' pLastRectAng keeps the painted strip so it can be invalidated before the next marker or on
     ''' reset. This call also records the target in pNodeOver and pNodeOverRelPos, which DragDrop
     ''' reads.
     ''' </summary>
@@ -1111,9 +1111,9 @@ Btn_e_DragDrop_Node_Fail:
                 Dim tRectAng As Rectangle = New Rectangle(New Point(0, tPosY - 5), New Size(Me.TREE_Main.Width, tPosY + 5))
                 ' Repaints only when the strip has moved, so repeated DragOver events in the same
                 ' zone do not flicker.
-                If tRectAng.Equals(Me.tLastRectAng) = False Then
+                If tRectAng.Equals(Me.pLastRectAng) = False Then
                     'invalidate last marked rectangle
-                    Me.TREE_Main.Invalidate(Me.tLastRectAng)
+                    Me.TREE_Main.Invalidate(Me.pLastRectAng)
                     Me.TREE_Main.Update()
 
                     'draw arrows
@@ -1125,7 +1125,7 @@ Btn_e_DragDrop_Node_Fail:
                     'draw Line
                     g.DrawLine(tPen, New Point(tHLeft, tPosY), New Point(tHRight, tPosY))
 
-                    Me.tLastRectAng = tRectAng
+                    Me.pLastRectAng = tRectAng
                 End If
                 tResetDestObjects = False
 
@@ -1134,15 +1134,15 @@ Btn_e_DragDrop_Node_Fail:
             'draw destPoly if parent
             If tAppendToNode = True Then
                 Dim tRectAng As Rectangle = New Rectangle(New Point(0, tPosY - 5), New Size(Me.TREE_Main.Width, tPosY + 5))
-                If tRectAng.Equals(Me.tLastRectAng) = False Then
+                If tRectAng.Equals(Me.pLastRectAng) = False Then
                     'invalidate last marked rectangle
-                    Me.TREE_Main.Invalidate(Me.tLastRectAng)
+                    Me.TREE_Main.Invalidate(Me.pLastRectAng)
                     Me.TREE_Main.Update()
 
                     Dim tDestPolyLeft() As Point = {New Point(tHLeft, tPosY + 4), New Point(tHLeft, tPosY + 4), New Point(tHRight, tPosY), New Point(tHRight, tPosY - 1), New Point(tHLeft, tPosY - 5)}
                     g.FillPolygon(tBrush, tDestPolyLeft)
 
-                    Me.tLastRectAng = tRectAng
+                    Me.pLastRectAng = tRectAng
                 End If
 
                 tResetDestObjects = False
@@ -1153,10 +1153,10 @@ Btn_e_DragDrop_Node_Fail:
         End If
 
         'clear rect
-        If tResetDestObjects = True AndAlso (Me.tLastRectAng.Height + Me.tLastRectAng.Width) > 0 Then
-            Me.TREE_Main.Invalidate(Me.tLastRectAng)
+        If tResetDestObjects = True AndAlso (Me.pLastRectAng.Height + Me.pLastRectAng.Width) > 0 Then
+            Me.TREE_Main.Invalidate(Me.pLastRectAng)
             Me.TREE_Main.Update()
-            Me.tLastRectAng = New Rectangle(0, 0, 0, 0)
+            Me.pLastRectAng = New Rectangle(0, 0, 0, 0)
 
         End If
 
