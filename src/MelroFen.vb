@@ -1334,7 +1334,6 @@ Btn_e_DragDrop_Node_Fail:
                     'copy tagContent manualy
                     If nNode.Tag Is Nothing AndAlso nSelectedNode.Tag IsNot Nothing Then
                         Using ms2 As New IO.MemoryStream()
-                            Dim bf2 As New Runtime.Serialization.Formatters.Binary.BinaryFormatter()
                             bf.Serialize(ms2, nSelectedNode.Tag)
                             ms2.Position = 0
                             nNode.Tag = bf.Deserialize(ms2)
