@@ -888,7 +888,7 @@ Btn_e_DragDrop_Node_Fail:
     End Sub
 
     Private pNodeUnderCursor As TreeNode = Nothing
-    Private pLastRectAng As Rectangle = New Rectangle(0, 0, 0, 0)
+    Private pLastRectAng As Rectangle = Rectangle.Empty
 
     Private Sub TREE_Main_AfterSelect(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs) Handles TREE_Main.AfterSelect
         If EditMode = True Then
@@ -1156,7 +1156,7 @@ Btn_e_DragDrop_Node_Fail:
         If tResetDestObjects = True AndAlso (Me.pLastRectAng.Height + Me.pLastRectAng.Width) > 0 Then
             Me.TREE_Main.Invalidate(Me.pLastRectAng)
             Me.TREE_Main.Update()
-            Me.pLastRectAng = New Rectangle(0, 0, 0, 0)
+            Me.pLastRectAng = Rectangle.Empty
 
         End If
 
