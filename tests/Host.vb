@@ -3,7 +3,7 @@ Imports System.Reflection
 
 ''' <summary>
 ''' Puts MelroFen on a shown form as a host does, answers its message boxes and raises the
-''' tree's protected events (see NOTES: testing a Windows Forms control under Mono).
+''' tree's protected events.
 ''' </summary>
 Public Module Host
     Public LastMessage As String

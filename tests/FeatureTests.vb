@@ -1,11 +1,11 @@
 Imports System.Globalization
 Imports System.Threading
 
-''' <summary>One test a job of JOBS.md, through the control on a shown form.</summary>
-Public Class JobTests
+''' <summary>One test for each thing the control does, through the control on a shown form.</summary>
+Public Class FeatureTests
 
     <Fact>
-    Public Sub Job01_LoadShowsTreeEditPanelAndTooltips()
+    Public Sub LoadShowsTreeEditPanelAndTooltips()
         Dim uc = Host.Show()
         Assert.True(uc.TREE_Main.Visible AndAlso uc.PAN_EditButtons.Visible)
         Assert.Equal("SearchUnmark", uc.IMGLST_Small.Images.Keys(11))
@@ -25,7 +25,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job02_EditModeSwitchesButtonsColourAndIcon()
+    Public Sub EditModeSwitchesButtonsColourAndIcon()
         Dim uc = Host.Show(EditMode:=False)
         Assert.False(uc.CMD_NodeNew.Enabled OrElse uc.CMD_NodeCopy.Enabled OrElse uc.CMD_NodeDelete.Enabled)
         uc.CHK_EditMode.Checked = True
@@ -40,7 +40,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job03_NewItemLandsAfterSelectionWithUniqueText()
+    Public Sub NewItemLandsAfterSelectionWithUniqueText()
         Dim uc = Host.Show()
         Dim changed = 0
         AddHandler uc.UCItemsChanged, Sub(s, e) changed += 1
@@ -57,7 +57,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job04_CopyInsertsNumberedCopyWithTag()
+    Public Sub CopyInsertsNumberedCopyWithTag()
         Dim uc = Host.Show()
         Dim n = uc.Nodes(1)
         n.Tag = "data"
@@ -71,7 +71,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job05_DeleteAsksAndSelectsPrevious()
+    Public Sub DeleteAsksAndSelectsPrevious()
         Dim uc = Host.Show()
         Dim n = uc.Nodes(1).Nodes(1)
         Host.Answer("Yes")
@@ -82,7 +82,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job06_RightClickRenamesSelectedNode()
+    Public Sub RightClickRenamesSelectedNode()
         Dim uc = Host.Show()
         Dim events As New List(Of String)
         AddHandler uc.UCNodeAfterLabelEdit, Sub(s, e) events.Add(e.Label)
@@ -99,7 +99,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job07_DragMovesNodeAfterTarget()
+    Public Sub DragMovesNodeAfterTarget()
         Dim uc = Host.Show()
         Host.Drag(uc, uc.Nodes(0), Host.At(uc, uc.Nodes(2), 14))
         Assert.Equal("Main 2,Main 3,Main 1,Main 4", Host.Texts(uc.Nodes))
@@ -111,7 +111,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job08_FileDropSelectsTargetOrAddsRootNode()
+    Public Sub FileDropSelectsTargetOrAddsRootNode()
         Dim uc = Host.Show()
         Dim got As New List(Of String)
         AddHandler uc.UCDragDrop_FromFileSystem, Sub(ByRef n As TreeNode, f As String()) got.Add(If(n Is Nothing, "-", n.Text) & ":" & f(0))
@@ -127,7 +127,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job09_EventsHandedOnOutsideEditMode()
+    Public Sub EventsHandedOnOutsideEditMode()
         Dim uc = Host.Show(EditMode:=False)
         Dim got As New List(Of String)
         AddHandler uc.UCDragDrop, Sub(s, e) got.Add("Drop")
@@ -157,7 +157,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job10_ImagePairsAndIconSize()
+    Public Sub ImagePairsAndIconSize()
         Dim uc = Host.Show()
         Dim small As Image = Nothing
         Dim index = uc.addToImgList(small, New Bitmap(24, 24))
@@ -173,7 +173,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job11_LargeIconPopupOnHover()
+    Public Sub LargeIconPopupOnHover()
         Dim uc = Host.Show(EditMode:=False)
         uc.ShowTreeIconsLarge = True
         Dim n = uc.Nodes(1)
@@ -191,7 +191,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job12_TestModeCreatesTestNodes()
+    Public Sub TestModeCreatesTestNodes()
         Dim uc As New TORTERIO.MelroFen()
         uc.Nodes.Add("old")
         Host.Show(Control:=uc)
